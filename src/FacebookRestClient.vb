@@ -264,11 +264,6 @@ Public Class FacebookRestClient
 #End Region
 
 #Region " Constants and Class Declarations"
-    ''' <summary>
-    ''' The host and path are stored without a scheme. The scheme is added for each request.
-    ''' </summary>
-    Private Const ServerURL As String = "api.facebook.com/restserver.php"
-
     Private m_APIKey As String
     Private m_Secret As String
     Private m_LoggedIn As Boolean
@@ -363,11 +358,11 @@ Public Class FacebookRestClient
     End Property
 
     ''' <summary>
-    ''' True when the latest call recorded a non-zero error code.
+    ''' The error code that the latest call recorded, or 0 when it recorded none.
     ''' </summary>
-    Public ReadOnly Property LastErrorNumber() As Boolean
+    Public ReadOnly Property LastErrorNumber() As Integer
         Get
-            Return m_LastErrorNumber <> 0
+            Return m_LastErrorNumber
         End Get
     End Property
 
@@ -2031,16 +2026,16 @@ Public Class FacebookRestClient
         ' failure.
         Try
             If UseSSL = False Then
-                fulldata = webClient.UploadData("http://" & ServerURL, "POST", byteParams)
+                fulldata = webClient.UploadData("http://" & My.Settings.ServerURL, "POST", byteParams)
             Else
-                fulldata = webClient.UploadData("https://" & ServerURL, "POST", byteParams)
+                fulldata = webClient.UploadData("https://" & My.Settings.ServerURL, "POST", byteParams)
             End If
         Catch e As System.Exception
             Return ""
         End Try
 
-        ' The response is decoded as ASCII, the same encoding used for the request body.
-        resultstr = System.Text.Encoding.ASCII.GetString(fulldata)
+        ' The response is decoded as UTF-8, the encoding the service sends.
+        resultstr = System.Text.Encoding.UTF8.GetString(fulldata)
 
         Return resultstr
 

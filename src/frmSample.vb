@@ -22,13 +22,13 @@ Public Class frmSample
             Exit Sub
         End If
 
-        ' The token must exist before GetLoginPage, and authGetSession only works after the user
+        ' The token must exist before UserLogonURL, and authGetSession only works after the user
         ' signs in, so this order of steps is required.
         Dim fb As New FacebookRestClient(strAPIKey, strSecret)
         '' Get the Auth token for the session
         fb.authCreateToken()
         '' Launch the login
-        Process.Start(fb.GetLoginPage())
+        Process.Start(fb.UserLogonURL)
 
         '' Wait for the user to log in
         MsgBox("Once you have logged into Facebook in the web browser window that was just opened, click OK to continue.", _

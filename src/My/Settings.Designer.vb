@@ -43,6 +43,18 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        ''' <summary>
+        ''' The host and path are stored without a scheme. The scheme is added for each request.
+        ''' </summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("api.facebook.com/restserver.php")>  _
+        Public ReadOnly Property ServerURL() As String
+            Get
+                Return CType(Me("ServerURL"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

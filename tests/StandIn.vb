@@ -1,0 +1,32 @@
+''' <summary>
+''' Points the client at the stand-in service (stubs/facebook, started by stubs/facebook/start)
+''' and holds the application that its data.json names.
+''' </summary>
+Friend Module StandIn
+
+    Public Const APIKey As String = "81ef3b2c98499f7cbfb922273f54dc58"
+    Public Const Secret As String = "6b4e6f2b9da43acd258b956513a320f8"
+
+    ''' <summary>
+    ''' Runs once, before the first client: Mono's settings do not load safely from several
+    ''' threads at once.
+    ''' </summary>
+    Sub New()
+        Global.FBAppSample.My.MySettings.Default("ServerURL") = "localhost:8443/restserver.php"
+    End Sub
+
+    Public Function NewClient(ByVal Secret As String) As FacebookRestClient
+        Return New FacebookRestClient(APIKey, Secret)
+    End Function
+
+    ''' <summary>
+    ''' Signs in as the program does: a token, then the session for it.
+    ''' </summary>
+    Public Function SignedInClient() As FacebookRestClient
+        Dim fb As FacebookRestClient = NewClient(Secret)
+        fb.authCreateToken()
+        fb.authGetSession()
+        Return fb
+    End Function
+
+End Module
