@@ -63,8 +63,8 @@ def signature(args, secret):
     return hashlib.md5((signed + secret).strip(" ").encode("ascii", "replace")).hexdigest()
 
 
-def ids(args, name, required=True):
-    if required and not args.get(name):
+def ids(args, name):
+    if not args.get(name):
         raise Fault(100, "Invalid parameter: %s" % name)
     return [item.strip() for item in args.get(name, "").split(",") if item.strip()]
 
@@ -99,11 +99,11 @@ def auth_create_token(args, app, session):
 def auth_get_session(args, app, session):
     if TOKENS.get(args.get("auth_token")) != app["api_key"]:
         raise Fault(100, "Invalid parameter: auth_token")
-    key = "%s-%s" % (secrets.token_hex(12), DATA["signed_in_user"])
-    SESSIONS[key] = {"api_key": app["api_key"], "uid": DATA["signed_in_user"], "expires": int(time.time()) + 86400,
-                     "secret": secrets.token_hex(16), "call_id": number(args.get("call_id", "0"), "call_id")}
-    new = SESSIONS[key]
-    return [("session_key", key), ("uid", new["uid"]), ("expires", new["expires"]), ("secret", new["secret"])]
+    key, uid, expires, secret = "%s-%s" % (secrets.token_hex(12), DATA["signed_in_user"]), \
+        DATA["signed_in_user"], int(time.time()) + 86400, secrets.token_hex(16)
+    SESSIONS[key] = {"api_key": app["api_key"], "uid": uid, "expires": expires, "secret": secret,
+                     "call_id": number(args.get("call_id", "0"), "call_id")}
+    return [("session_key", key), ("uid", uid), ("expires", expires), ("secret", secret)]
 
 
 def users_get_logged_in_user(args, app, session):
@@ -151,11 +151,15 @@ def events_get(args, app, session):
     return [("event", events)]
 
 
+def member_lists(table, args, name, names):
+    lists = DATA[table].get(args.get(name))
+    if lists is None:
+        raise Fault(100, "Invalid parameter: %s" % name)
+    return [(listed, {"uid": lists[listed]}) for listed in names]
+
+
 def events_get_members(args, app, session):
-    replies = DATA["event_members"].get(args.get("eid"))
-    if replies is None:
-        raise Fault(100, "Invalid parameter: eid")
-    return [(status, {"uid": replies[status]}) for status in ("attending", "unsure", "declined", "not_replied")]
+    return member_lists("event_members", args, "eid", ("attending", "unsure", "declined", "not_replied"))
 
 
 def friends_get(args, app, session):
@@ -184,10 +188,7 @@ def groups_get(args, app, session):
 
 
 def group_get_members(args, app, session):
-    roles = DATA["group_members"].get(args.get("gid"))
-    if roles is None:
-        raise Fault(100, "Invalid parameter: gid")
-    return [(role, {"uid": roles[role]}) for role in ("members", "admins", "officers", "not_replied")]
+    return member_lists("group_members", args, "gid", ("members", "admins", "officers", "not_replied"))
 
 
 def notifications_get(args, app, session):
