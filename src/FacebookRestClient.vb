@@ -341,13 +341,12 @@ Public Class FacebookRestClient
     End Property
 
     ''' <summary>
-    ''' This is True only when the stored expiry equals the bare epoch. The decoder returns that
-    ''' for a missing, empty or unparseable "expires". A value of "0" is converted to local time
-    ''' and matches only where the local offset is zero.
+    ''' True when the stored expiry is the epoch: bare, as the decoder returns for a missing,
+    ''' empty or unparseable "expires", or in local time, as it returns for "0".
     ''' </summary>
     Public ReadOnly Property InfiniteSession() As Boolean
         Get
-            Return m_SessionExpires = New DateTime(1970, 1, 1)
+            Return m_SessionExpires = New DateTime(1970, 1, 1) Or m_SessionExpires = New DateTime(1970, 1, 1).ToLocalTime
         End Get
     End Property
 
@@ -462,6 +461,9 @@ Public Class FacebookRestClient
 
         TempResult = callRemoteMethod("facebook.auth.getSession", FuncParams)
 
+        ' An empty reply means that no answer came, so nothing is stored.
+        If TempResult = "" Then Return False
+
         If Me.IsFacebookError(TempResult) Then
             Me.ParseFacebookError(TempResult)
             If m_UseExceptionBasedErrors Then Throw New Exception("A Facebook Error occured in the " & m_LastErrorFunction & " function. The error code returned was " & m_LastErrorNumber & "." & vbCrLf & vbCrLf & "From Facebook: " & Me.m_LastErrorMessage)
@@ -496,7 +498,7 @@ Public Class FacebookRestClient
 
         Me.ClearLastError()
 
-        If Not m_LoggedIn Then Return False
+        If Not m_LoggedIn Then Return ""
 
         Dim TempResult As String, FuncParams As New System.Collections.Specialized.NameValueCollection
 
@@ -1139,7 +1141,7 @@ Public Class FacebookRestClient
         If Not m_LoggedIn Then Return False
 
         Dim TempResult As String, Messages As String, Pokes As String, _
-        Groups As String, Events As String, Requests As String, _
+        Groups As String, Events As String, Requests As String, Shares As String, _
         TempCount3 As Integer, _
         TempCount5 As Integer, _
         TempCount6 As Integer, _
@@ -1148,6 +1150,8 @@ Public Class FacebookRestClient
         Statistics = New Statistics
 
         TempResult = callRemoteMethod("facebook.notifications.get")
+
+        If TempResult = "" Then Return False
 
         If Me.IsFacebookError(TempResult) Then
             Me.ParseFacebookError(TempResult)
@@ -1166,6 +1170,12 @@ Public Class FacebookRestClient
         If Not Pokes = "" Then
             Statistics.UnreadPokes = CInt(Me.GetXMLData(Pokes, "unread"))
             Statistics.LastPokeTime = Me.DecodeFacebookTimestamp(Me.GetXMLData(Pokes, "most_recent"))
+        End If
+
+        Shares = Me.GetXMLData(TempResult, "shares")
+        If Not Shares = "" Then
+            Statistics.UnreadShares = CInt(Me.GetXMLData(Shares, "unread"))
+            Statistics.LastShareTime = Me.DecodeFacebookTimestamp(Me.GetXMLData(Shares, "most_recent"))
         End If
 
         Requests = Me.GetXMLData(TempResult, "friend_requests")
@@ -1691,7 +1701,8 @@ Public Class FacebookRestClient
             Profiles(i).PictureURL = Replace(GetXMLData(UsersTemp(i), "pic"), "&amp;", "&")
             Profiles(i).PictureBigURL = Replace(GetXMLData(UsersTemp(i), "pic_big"), "&amp;", "&")
 
-            Dim UserSex As String = GetXMLData(UsersTemp(i), "sex")
+            ' The meeting_sex list has sex children of its own, so it is cut out for this lookup.
+            Dim UserSex As String = GetXMLData(Replace(UsersTemp(i), GetXMLData(UsersTemp(i), "meeting_sex"), "", 1, 1), "sex")
             If UserSex = "male" Then
                 Profiles(i).Gender = Gender.Male
             ElseIf UserSex = "female" Then
@@ -2014,7 +2025,7 @@ Public Class FacebookRestClient
         ' the signed fields are the same set.
         For counter = 0 To Parameters.Count - 1
             If Not requestString = "" Then requestString &= "&"
-            requestString &= Parameters.Keys.Item(counter) & "=" & Parameters.Item(counter)
+            requestString &= Parameters.Keys.Item(counter) & "=" & WebUtility.UrlEncode(Parameters.Item(counter))
         Next
 
         webClient.Headers.Add("Content-Type", "application/x-www-form-urlencoded")
@@ -2074,7 +2085,7 @@ Public Class FacebookRestClient
 
         Dim data() As Byte, result() As Byte
 
-        data = System.Text.Encoding.ASCII.GetBytes(SignString)
+        data = System.Text.Encoding.UTF8.GetBytes(SignString)
 
         result = SessionMD5.ComputeHash(data)
 

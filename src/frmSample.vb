@@ -62,10 +62,12 @@ Public Class frmSample
         lblUserID.Text = fb.CurrentUserID
         ' If both names are empty this shows a single space.
         lblFullName.Text = fbInfo.Firstname & " " & fbInfo.Lastname
-        ' Only City is checked. When it is empty the label is left untouched and keeps any text
-        ' from an earlier click.
+        ' Only City is checked. When it is empty the label is cleared, so no text from an earlier
+        ' click stays.
         If fbInfo.HometownLocation.City <> "" Then
             lblHomeTown.Text = fbInfo.HometownLocation.City & ", " & fbInfo.HometownLocation.State
+        Else
+            lblHomeTown.Text = ""
         End If
 
         ' The picture box loads the image from this address and stretches it to 84 by 87.

@@ -77,9 +77,11 @@ Public Class ProfileTests
 
     <Fact>
     Public Sub RunsAnFqlQuery()
-        Dim result As String = SignedInClient().fqlQuery("SELECT first_name, hometown_location FROM user WHERE uid = 100002")
+        Dim fb As FacebookRestClient = SignedInClient()
+        Dim result As String = fb.fqlQuery("SELECT first_name, hometown_location FROM user WHERE uid = 100002")
         Assert.Contains("<first_name>Marcus</first_name>", result)
         Assert.Contains("<city>Lagos</city>", result)
+        Assert.Contains("<eid>200003</eid>", fb.fqlQuery("SELECT eid FROM event WHERE name = 'Picnic & Games'"))
     End Sub
 
 End Class

@@ -59,6 +59,8 @@ Public Class SocialTests
         Assert.Equal(3, stats.UnreadMessages)
         Assert.Equal(ProfileTests.FromUnix(1765700000), stats.LastMessageTime)
         Assert.Equal(1, stats.UnreadPokes)
+        Assert.Equal(2, stats.UnreadShares)
+        Assert.Equal(ProfileTests.FromUnix(1765550000), stats.LastShareTime)
         Assert.Equal({"100005"}, stats.FriendRequests)
         Assert.Equal({"300002"}, stats.GroupInvites)
         Assert.Equal({"200003"}, stats.EventInvites)

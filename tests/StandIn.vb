@@ -6,13 +6,14 @@ Friend Module StandIn
 
     Public Const APIKey As String = "81ef3b2c98499f7cbfb922273f54dc58"
     Public Const Secret As String = "6b4e6f2b9da43acd258b956513a320f8"
+    Public Const ServerURL As String = "localhost:8443/restserver.php"
 
     ''' <summary>
     ''' Runs once, before the first client: Mono's settings do not load safely from several
     ''' threads at once.
     ''' </summary>
     Sub New()
-        Global.FBAppSample.My.MySettings.Default("ServerURL") = "localhost:8443/restserver.php"
+        Global.FBAppSample.My.MySettings.Default("ServerURL") = ServerURL
     End Sub
 
     Public Function NewClient(ByVal Secret As String) As FacebookRestClient

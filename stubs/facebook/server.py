@@ -16,6 +16,7 @@ import ssl
 import struct
 import threading
 import time
+import urllib.parse
 import zlib
 from xml.sax.saxutils import escape
 
@@ -46,10 +47,8 @@ def element(name, value):
 
 
 def render(pairs):
-    """Plain elements go before nested blocks, so a name that a block reuses is found in its own place first."""
-    pairs = list(pairs)
-    return "".join(element(k, v) for k, v in pairs if not isinstance(v, dict)) + \
-        "".join(element(k, v) for k, v in pairs if isinstance(v, dict))
+    """Elements in the order given, which for users is the order of the fields asked for."""
+    return "".join(element(k, v) for k, v in pairs)
 
 
 def reply(method, result):
@@ -60,7 +59,7 @@ def reply(method, result):
 
 def signature(args, secret):
     signed = "".join("%s=%s" % (key, args[key]) for key in sorted(args) if key != "sig")
-    return hashlib.md5((signed + secret).strip(" ").encode("ascii", "replace")).hexdigest()
+    return hashlib.md5((signed + secret).strip(" ").encode("utf-8")).hexdigest()
 
 
 def ids(args, name):
@@ -99,8 +98,10 @@ def auth_create_token(args, app, session):
 def auth_get_session(args, app, session):
     if TOKENS.get(args.get("auth_token")) != app["api_key"]:
         raise Fault(100, "Invalid parameter: auth_token")
+    # A session_seconds of 0 gives a session that never expires, sent as expires 0.
+    seconds = app["session_seconds"]
     key, uid, expires, secret = "%s-%s" % (secrets.token_hex(12), DATA["signed_in_user"]), \
-        DATA["signed_in_user"], int(time.time()) + 86400, secrets.token_hex(16)
+        DATA["signed_in_user"], int(time.time()) + seconds if seconds else 0, secrets.token_hex(16)
     SESSIONS[key] = {"api_key": app["api_key"], "uid": uid, "expires": expires, "secret": secret,
                      "call_id": number(args.get("call_id", "0"), "call_id")}
     return [("session_key", key), ("uid", uid), ("expires", expires), ("secret", secret)]
@@ -254,7 +255,7 @@ def call(args):
         if args.get("sig") not in [signature(args, key) for key in keys]:
             raise Fault(104, "Incorrect signature")
         if method not in NO_SESSION:
-            if session is None or session["api_key"] != app["api_key"] or session["expires"] < time.time():
+            if session is None or session["api_key"] != app["api_key"] or 0 < session["expires"] < time.time():
                 raise Fault(102, "Session key invalid or no longer valid")
             call_id = number(args.get("call_id", ""), "call_id")
             if call_id <= session["call_id"]:
@@ -278,8 +279,7 @@ class Handler(http.server.BaseHTTPRequestHandler):
         if self.path != "/restserver.php":
             return self.send_error(404)
         body = self.rfile.read(int(self.headers.get("Content-Length", 0))).decode("utf-8", "replace")
-        # The client joins the fields with & and = and does not URL-encode the values.
-        args = dict(pair.split("=", 1) for pair in body.split("&") if "=" in pair)
+        args = dict(urllib.parse.parse_qsl(body, keep_blank_values=True))
         try:
             xml = reply(*call(args))
         except Fault as fault:
