@@ -2009,7 +2009,7 @@ Public Class FacebookRestClient
             FinalSig = GenerateSignature(Parameters)
         Catch ex As Exception
             ' A signing failure returns an empty response. Callers see no error element and no
-            ' data, so they report zero results.
+            ' data, so they report zero results or failure.
             Return ""
         End Try
 

@@ -1,19 +1,11 @@
 Public Class EventTests
 
-    Private Shared Function EIDs(ByVal Events() As FacebookRestClient.FacebookEvent) As String
-        Dim ids As String = ""
-        For i As Integer = 0 To Events.Length - 1
-            ids &= Events(i).EID & " "
-        Next
-        Return Trim(ids)
-    End Function
-
     <Fact>
     Public Sub GetsEventsInEachForm()
         Dim fb As FacebookRestClient = SignedInClient(), events() As FacebookRestClient.FacebookEvent = Nothing
 
         Assert.Equal(3, fb.eventsGet(events))
-        Assert.Equal("200001 200002 200003", EIDs(events))
+        Assert.Equal("200001 200002 200003", Listed(events, Function(e) e.EID))
 
         Dim one As New FacebookRestClient.FacebookEvent
         Assert.True(fb.eventsGet("200002", one))
@@ -23,10 +15,10 @@ Public Class EventTests
 
         Dim ids() As String = {"200001", "200003"}
         Assert.Equal(2, fb.eventsGet(ids, events))
-        Assert.Equal("200001 200003", EIDs(events))
+        Assert.Equal("200001 200003", Listed(events, Function(e) e.EID))
 
         Assert.Equal(2, fb.eventsGet(ProfileTests.FromUnix(1774000000), ProfileTests.FromUnix(1782000000), events))
-        Assert.Equal("200002 200003", EIDs(events))
+        Assert.Equal("200002 200003", Listed(events, Function(e) e.EID))
 
         Assert.Equal(1, fb.eventsGet(FacebookRestClient.RSVPStatus.Unsure, events))
         Assert.Equal("200002", events(0).EID)
@@ -37,11 +29,8 @@ Public Class EventTests
     Public Sub MergesTheReplyListsOfAnEvent()
         Dim members() As FacebookRestClient.EventMembership = Nothing
         Assert.Equal(5, SignedInClient().eventsGetMembers("200001", members))
-        Dim found As String = ""
-        For i As Integer = 0 To members.Length - 1
-            found &= members(i).UserID & ":" & members(i).RSVPStatus.ToString() & " "
-        Next
-        Assert.Equal("100001:Attending 100002:Attending 100003:Unsure 100004:Declined 100005:NotReplied ", found)
+        Assert.Equal("100001:Attending 100002:Attending 100003:Unsure 100004:Declined 100005:NotReplied",
+                     Listed(members, Function(m) m.UserID & ":" & m.RSVPStatus.ToString()))
     End Sub
 
 End Class

@@ -45,11 +45,8 @@ Public Class SocialTests
     Public Sub MergesTheRolesOfAGroup()
         Dim members() As FacebookRestClient.GroupMembership = Nothing
         Assert.Equal(6, SignedInClient().groupGetMembers("300001", members))
-        Dim found As String = ""
-        For i As Integer = 0 To members.Length - 1
-            found &= members(i).UserID & ":" & members(i).MembershipType.ToString() & " "
-        Next
-        Assert.Equal("100001:Member 100002:Member 100003:Member 100001:Officer 100002:Admin 100004:NotReplied ", found)
+        Assert.Equal("100001:Member 100002:Member 100003:Member 100001:Officer 100002:Admin 100004:NotReplied",
+                     Listed(members, Function(m) m.UserID & ":" & m.MembershipType.ToString()))
     End Sub
 
     <Fact>

@@ -21,6 +21,17 @@ Friend Module StandIn
     End Function
 
     ''' <summary>
+    ''' Each item as Show gives it, joined by spaces, so that a whole list is checked at once.
+    ''' </summary>
+    Public Function Listed(Of T)(ByVal Items() As T, ByVal Show As Func(Of T, String)) As String
+        Dim found As String = ""
+        For i As Integer = 0 To Items.Length - 1
+            found &= Show(Items(i)) & " "
+        Next
+        Return Trim(found)
+    End Function
+
+    ''' <summary>
     ''' Signs in as the program does: a token, then the session for it.
     ''' </summary>
     Public Function SignedInClient() As FacebookRestClient

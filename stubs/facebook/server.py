@@ -15,7 +15,6 @@ import secrets
 import ssl
 import struct
 import threading
-import time
 import urllib.parse
 import zlib
 from xml.sax.saxutils import escape
@@ -98,13 +97,12 @@ def auth_create_token(args, app, session):
 def auth_get_session(args, app, session):
     if TOKENS.get(args.get("auth_token")) != app["api_key"]:
         raise Fault(100, "Invalid parameter: auth_token")
-    # A session_seconds of 0 gives a session that never expires, sent as expires 0.
-    seconds = app["session_seconds"]
-    key, uid, expires, secret = "%s-%s" % (secrets.token_hex(12), DATA["signed_in_user"]), \
-        DATA["signed_in_user"], int(time.time()) + seconds if seconds else 0, secrets.token_hex(16)
-    SESSIONS[key] = {"api_key": app["api_key"], "uid": uid, "expires": expires, "secret": secret,
+    # Sessions never expire, which the service tells with expires 0.
+    key, uid, secret = "%s-%s" % (secrets.token_hex(12), DATA["signed_in_user"]), \
+        DATA["signed_in_user"], secrets.token_hex(16)
+    SESSIONS[key] = {"api_key": app["api_key"], "uid": uid, "secret": secret,
                      "call_id": number(args.get("call_id", "0"), "call_id")}
-    return [("session_key", key), ("uid", uid), ("expires", expires), ("secret", secret)]
+    return [("session_key", key), ("uid", uid), ("expires", 0), ("secret", secret)]
 
 
 def users_get_logged_in_user(args, app, session):
@@ -255,7 +253,7 @@ def call(args):
         if args.get("sig") not in [signature(args, key) for key in keys]:
             raise Fault(104, "Incorrect signature")
         if method not in NO_SESSION:
-            if session is None or session["api_key"] != app["api_key"] or 0 < session["expires"] < time.time():
+            if session is None or session["api_key"] != app["api_key"]:
                 raise Fault(102, "Session key invalid or no longer valid")
             call_id = number(args.get("call_id", ""), "call_id")
             if call_id <= session["call_id"]:
