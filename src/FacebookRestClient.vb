@@ -1142,9 +1142,9 @@ Public Class FacebookRestClient
 
         Dim TempResult As String, Messages As String, Pokes As String, _
         Groups As String, Events As String, Requests As String, Shares As String, _
-        TempCount3 As Integer, _
-        TempCount5 As Integer, _
-        TempCount6 As Integer, _
+        FriendRequestCount As Integer, _
+        EventInviteCount As Integer, _
+        GroupInviteCount As Integer, _
         TempID As String
 
         Statistics = New Statistics
@@ -1184,30 +1184,30 @@ Public Class FacebookRestClient
         ReDim Statistics.FriendRequests(0)
         TempID = Me.GetXMLData(TempResult, "uid")
         While Not TempID = ""
-            ReDim Preserve Statistics.FriendRequests(TempCount3)
-            Statistics.FriendRequests(TempCount3) = TempID
-            TempCount3 += 1
-            TempID = Me.GetXMLData(TempResult, "uid", TempCount3)
+            ReDim Preserve Statistics.FriendRequests(FriendRequestCount)
+            Statistics.FriendRequests(FriendRequestCount) = TempID
+            FriendRequestCount += 1
+            TempID = Me.GetXMLData(TempResult, "uid", FriendRequestCount)
         End While
 
         Groups = Me.GetXMLData(TempResult, "group_invites")
         ReDim Statistics.GroupInvites(0)
         TempID = Me.GetXMLData(TempResult, "gid")
         While Not TempID = ""
-            ReDim Preserve Statistics.GroupInvites(TempCount6)
-            Statistics.GroupInvites(TempCount6) = TempID
-            TempCount6 += 1
-            TempID = Me.GetXMLData(TempResult, "gid", TempCount6)
+            ReDim Preserve Statistics.GroupInvites(GroupInviteCount)
+            Statistics.GroupInvites(GroupInviteCount) = TempID
+            GroupInviteCount += 1
+            TempID = Me.GetXMLData(TempResult, "gid", GroupInviteCount)
         End While
 
         Events = Me.GetXMLData(TempResult, "event_invites")
         ReDim Statistics.EventInvites(0)
         TempID = Me.GetXMLData(TempResult, "eid")
         While Not TempID = ""
-            ReDim Preserve Statistics.EventInvites(TempCount5)
-            Statistics.EventInvites(TempCount5) = TempID
-            TempCount5 += 1
-            TempID = Me.GetXMLData(TempResult, "eid", TempCount5)
+            ReDim Preserve Statistics.EventInvites(EventInviteCount)
+            Statistics.EventInvites(EventInviteCount) = TempID
+            EventInviteCount += 1
+            TempID = Me.GetXMLData(TempResult, "eid", EventInviteCount)
         End While
 
         Return True
