@@ -1731,7 +1731,6 @@ Public Class FacebookRestClient
             End If
 
             'Get Affiliations
-            Dim UserAffiliations(0) As AffiliationInfo
             Dim TempAffilations As String = GetXMLData(UsersTemp(i), "affiliations")
             If Not TempAffilations = "" Then
                 Dim Affil As String = GetXMLData(TempAffilations, "affiliation")
@@ -1830,7 +1829,6 @@ Public Class FacebookRestClient
                 End While
             End If
 
-            Dim UserSchools(0) As SchoolInfo
             Dim TempEducation As String = GetXMLData(UsersTemp(i), "education_history")
             If Not TempEducation = "" Then
                 Dim Education As String = GetXMLData(TempEducation, "education_info")
@@ -1854,7 +1852,6 @@ Public Class FacebookRestClient
                 End While
             End If
 
-            Dim UserWork(0) As WorkInfo
             Dim TempWorkHistory As String = GetXMLData(UsersTemp(i), "work_history")
             If Not TempWorkHistory = "" Then
                 Dim WorkItem As String = GetXMLData(TempWorkHistory, "work_info")
