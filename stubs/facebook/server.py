@@ -27,7 +27,7 @@ APPS = {app["api_key"]: app for app in DATA["applications"]}
 USERS = {user["uid"]: user for user in DATA["users"]}
 LOCK = threading.Lock()
 TOKENS = {}    # auth token -> api_key
-SESSIONS = {}  # session key -> api_key, uid, expires, secret and the last call_id
+SESSIONS = {}  # session key -> api_key, uid, secret and the last call_id
 NO_SESSION = ("auth.createToken", "auth.getSession")
 
 
@@ -98,8 +98,8 @@ def auth_get_session(args, app, session):
     if TOKENS.get(args.get("auth_token")) != app["api_key"]:
         raise Fault(100, "Invalid parameter: auth_token")
     # Sessions never expire, which the service tells with expires 0.
-    key, uid, secret = "%s-%s" % (secrets.token_hex(12), DATA["signed_in_user"]), \
-        DATA["signed_in_user"], secrets.token_hex(16)
+    uid, secret = DATA["signed_in_user"], secrets.token_hex(16)
+    key = "%s-%s" % (secrets.token_hex(12), uid)
     SESSIONS[key] = {"api_key": app["api_key"], "uid": uid, "secret": secret,
                      "call_id": number(args.get("call_id", "0"), "call_id")}
     return [("session_key", key), ("uid", uid), ("expires", 0), ("secret", secret)]
